@@ -21,7 +21,6 @@ Partial Class NULL
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(246, 99)
-        Me.Enabled = False
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "NULL"
