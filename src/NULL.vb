@@ -65,29 +65,32 @@ Public Class NULL
             Dim saltValueBytes As Byte() = Encoding.UTF8.GetBytes(key)
             des.Key = ResizeBytesArray(saltValueBytes, des.Key.Length)
             des.IV = ResizeBytesArray(saltValueBytes, des.IV.Length)
-            Dim fs As New FileStream(fileName, FileMode.Open, _
-                FileAccess.Read)
-            '読込み用の変換を作成
-            Dim ct As ICryptoTransform = des.CreateDecryptor()
-            Dim cs As New CryptoStream(fs, ct, _
-                CryptoStreamMode.Read)
-            '元に戻したものの保存先のファイル名
-            Dim decFileName As String
-            If fileName.ToLower.EndsWith(".dll") Then
-                decFileName = fileName.Substring(0, fileName.Length - 4)
-            Else
-                decFileName = fileName & ".dec"
-            End If
-            Dim sr As New StreamWriter(decFileName, False, _
-                System.Text.Encoding.GetEncoding("sjis"))
-            Dim tr As New StreamReader(cs, Encoding.GetEncoding("sjis"))
-            sr.Write(tr.ReadToEnd)
-            'そつなく閉じる処理
-            sr.Flush()
-            tr.Close()
-            sr.Close()
-            cs.Close()
-            fs.Close()
+            Using fs As New FileStream(fileName, FileMode.Open, _
+                    FileAccess.Read)
+                '読込み用の変換を作成
+                Dim ct As ICryptoTransform = des.CreateDecryptor()
+                Using cs As New CryptoStream(fs, ct, _
+                        CryptoStreamMode.Read)
+                    '元に戻したものの保存先のファイル名
+                    Dim decFileName As String
+                    If fileName.ToLower.EndsWith(".dll") Then
+                        decFileName = fileName.Substring(0, fileName.Length - 4)
+                    Else
+                        decFileName = fileName & ".dec"
+                    End If
+                    Using sr As New StreamWriter(decFileName, False, _
+                            System.Text.Encoding.GetEncoding("sjis"))
+                        Dim tr As New StreamReader(cs, Encoding.GetEncoding("sjis"))
+                        sr.Write(tr.ReadToEnd)
+                        'そつなく閉じる処理
+                        sr.Flush()
+                        tr.Close()
+                        sr.Close()
+                    End Using
+                    cs.Close()
+                End Using
+                fs.Close()
+            End Using
             ret = True
         Catch ex As Exception
             Throw ex
