@@ -109,7 +109,7 @@ Public Class NULL
             Else
                 Dim j As Integer = 0
                 For i As Integer = 0 To bytes.Length - 1
-                    newBytes(j) = CType(newBytes(j) Xor bytes(i), Byte)
+                    newBytes(j) = newBytes(j) Xor bytes(i)
                     j += 1
                     If j >= newBytes.Length Then
                         j = 0
