@@ -35,9 +35,9 @@ Public Class NULL
             fs.Close()
 
             Dim des As New DESCryptoServiceProvider()
-            Dim saltValueBytes As Byte() = Encoding.UTF8.GetBytes(key)
-            des.Key = ResizeBytesArray(saltValueBytes, des.Key.Length)
-            des.IV = ResizeBytesArray(saltValueBytes, des.IV.Length)
+            Dim keyBytes As Byte() = Encoding.UTF8.GetBytes(key)
+            des.Key = ResizeBytesArray(keyBytes, des.Key.Length)
+            des.IV = ResizeBytesArray(keyBytes, des.IV.Length)
             '書き込むファイルを開く
             Dim enFile As String = fileName & ".dat"
             Dim outFs As New FileStream(enFile, FileMode.Create, FileAccess.Write)
@@ -62,9 +62,9 @@ Public Class NULL
             'Create DES Transformations
             Dim des As New DESCryptoServiceProvider()
             '適当なキーを設定する
-            Dim saltValueBytes As Byte() = Encoding.UTF8.GetBytes(key)
-            des.Key = ResizeBytesArray(saltValueBytes, des.Key.Length)
-            des.IV = ResizeBytesArray(saltValueBytes, des.IV.Length)
+            Dim keyBytes As Byte() = Encoding.UTF8.GetBytes(key)
+            des.Key = ResizeBytesArray(keyBytes, des.Key.Length)
+            des.IV = ResizeBytesArray(keyBytes, des.IV.Length)
             Using fs As New FileStream(fileName, FileMode.Open, _
                     FileAccess.Read)
                 '読込み用の変換を作成
