@@ -78,14 +78,14 @@ Public Class NULL
                     Else
                         decFileName = fileName & ".dec"
                     End If
-                    Using sr As New StreamWriter(decFileName, False, _
+                    Using sw As New StreamWriter(decFileName, False, _
                             System.Text.Encoding.GetEncoding("sjis"))
                         Dim tr As New StreamReader(cs, Encoding.GetEncoding("sjis"))
-                        sr.Write(tr.ReadToEnd)
+                        sw.Write(tr.ReadToEnd)
                         'そつなく閉じる処理
-                        sr.Flush()
+                        sw.Flush()
                         tr.Close()
-                        sr.Close()
+                        sw.Close()
                     End Using
                     cs.Close()
                 End Using
